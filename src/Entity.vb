@@ -207,7 +207,7 @@ Public Class Entity
             Return CadObj.GetBulge(Index)
         End Get
         Set(value As Double)
-            CadObj.GetBulge(Index) = value
+            CadObj.SetBulge(Index, value)
         End Set
     End Property
     ''' <summary>

@@ -12,3 +12,12 @@ Friend Module Cad
         Assert.True(Apption.Connect(True, True))
     End Sub
 End Module
+
+Friend Module Near
+    ''' <summary>
+    ''' Compares points and lists of numbers to nine decimal places.
+    ''' </summary>
+    Sub AssertNear(expected As Double(), actual As Double())
+        Assert.Equal(expected.Select(Function(x) Math.Round(x, 9) + 0.0), actual.Select(Function(x) Math.Round(x, 9) + 0.0))
+    End Sub
+End Module

@@ -45,7 +45,7 @@ Public Class CadLayer
 
     Public ReadOnly Property Used As Boolean
         Get
-            Return False
+            Return Doc.Entities.Exists(Function(e) String.Equals(e.Item(8), Name, StringComparison.OrdinalIgnoreCase))
         End Get
     End Property
 
