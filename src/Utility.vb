@@ -193,7 +193,7 @@ Public Class Utility
             End Try
         End While
         If Not h Is Nothing Then
-            Return New Entity(h)
+            Return h
         Else
             Return Nothing
         End If

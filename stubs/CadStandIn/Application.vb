@@ -10,7 +10,11 @@ Public Class CadApplication
 
     Public ReadOnly Property ActiveDocument As CadDocument
         Get
-            If Session Is Nothing Then Session = New CadDocument
+            If Session Is Nothing Then
+                Session = New CadDocument
+                ' As a CAD does on opening a drawing, acaddoc.lsp in the working folder is evaluated.
+                If IO.File.Exists("acaddoc.lsp") Then Session.SendCommand(IO.File.ReadAllText("acaddoc.lsp"))
+            End If
             Return Session
         End Get
     End Property

@@ -6,6 +6,7 @@ Public Class CadDocument
     Public ReadOnly ModelSpace As New CadModelSpace With {.Doc = Me}
     Public ReadOnly SelectionSets As New CadSelectionSets With {.Doc = Me}
     Friend ReadOnly Entities As New List(Of CadEntity)
+    Private ReadOnly Commands As New CommandLine With {.Doc = Me}
     Private LastHandle As Integer = &H1FF
     Private ReadOnly Variables As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
         {"CLAYER", "0"}, {"TEXTSTYLE", "Standard"}, {"PLINEWID", 0.0}, {"USERS1", ""}, {"USERR1", 0.0}}
@@ -24,6 +25,13 @@ Public Class CadDocument
         If name.ToUpper = "CLAYER" Then value = Layers.Item(CStr(value)).Name
         If name.ToUpper = "TEXTSTYLE" Then value = TextStyles.Item(CStr(value)).Name
         Variables(name) = If(TypeOf old Is String, CStr(value), CObj(CDbl(value)))
+    End Sub
+
+    ''' <summary>
+    ''' Reads the text as typed at the command line.
+    ''' </summary>
+    Public Sub SendCommand(text As String)
+        Commands.Run(text)
     End Sub
 
     ''' <summary>

@@ -256,6 +256,39 @@ Public Class CadEntity
     End Function
 #End Region
 
+#Region "AutoLISP: the data list; group -3 holds extended data, a list per application"
+    ''' <summary>
+    ''' The list entget gives, with the extended data of the applications named in apps.
+    ''' </summary>
+    Friend Function Entget(apps As List(Of Object)) As Object
+        If Type = "DIMENSION" Then Item(42) = Measurement
+        Dim xdata = Extended.Where(Function(x) apps.Exists(Function(a) String.Equals(a, x.Car, StringComparison.OrdinalIgnoreCase))).ToList
+        Dim groups = Data.Where(Function(g) CInt(g.Car) <> -3).Cast(Of Object).ToList
+        If xdata.Count > 0 Then groups.Add(New Cons(-3, FromList(xdata)))
+        Return FromList(groups)
+    End Function
+
+    ''' <summary>
+    ''' Writes the list back; its extended data replaces that of the same applications, which must
+    ''' be registered.
+    ''' </summary>
+    Friend Sub Entmod(list As Object, registered As HashSet(Of String))
+        Dim groups = ToList(list).Cast(Of Cons).ToList
+        Dim xdata = groups.Where(Function(g) CInt(g.Car) = -3).SelectMany(Function(g) ToList(g.Cdr)).ToList
+        Dim unknown = xdata.Find(Function(x) Not registered.Contains(x.Car))
+        If unknown IsNot Nothing Then Throw New ArgumentException("application not registered: " & Print(unknown.Car))
+        xdata.InsertRange(0, Extended.Where(Function(x) Not xdata.Exists(Function(n) String.Equals(n.Car, x.Car, StringComparison.OrdinalIgnoreCase))))
+        groups.RemoveAll(Function(g) CInt(g.Car) = -3 OrElse CInt(g.Car) = -1)
+        groups.Insert(0, New Cons(-1, Me))
+        If xdata.Count > 0 Then groups.Add(New Cons(-3, FromList(xdata)))
+        Data = groups
+    End Sub
+
+    Private Function Extended() As List(Of Object)
+        Return ToList(If(Has(-3), Item(-3), Nothing))
+    End Function
+#End Region
+
 #Region "Editing"
     Public Function Copy() As CadEntity
         Return Doc.Add(Data)

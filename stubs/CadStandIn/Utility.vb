@@ -4,12 +4,12 @@ Imports System.Globalization
 
 Public Class CadUtility
     ''' <summary>
-    ''' Prints the prompt and reads the person's answer; Escape is an error.
+    ''' Prints the prompt and reads the person's answer; Escape is an error unless canBeEmpty.
     ''' </summary>
-    Friend Shared Function Ask(prompt As String) As String
+    Friend Shared Function Ask(prompt As String, Optional canBeEmpty As Boolean = False) As String
         Console.WriteLine(prompt)
-        Dim answer = Console.ReadLine()
-        If String.IsNullOrEmpty(answer) Then Throw New OperationCanceledException("*Cancel*")
+        Dim answer = If(Console.ReadLine(), "")
+        If answer = "" AndAlso Not canBeEmpty Then Throw New OperationCanceledException("*Cancel*")
         Return answer
     End Function
 
