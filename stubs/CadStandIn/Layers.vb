@@ -19,7 +19,7 @@ Public Class CadLayers
     ''' </summary>
     Public Function Item(index As Object) As CadLayer
         If Not TypeOf index Is String Then Return List(CInt(index))
-        Dim found = List.Find(Function(l) String.Equals(l.Name, index, StringComparison.OrdinalIgnoreCase))
+        Dim found = Named(index)
         If found Is Nothing Then Throw New ArgumentException("No layer named " & index)
         Return found
     End Function
@@ -28,11 +28,15 @@ Public Class CadLayers
     ''' An existing name returns that layer.
     ''' </summary>
     Public Function Add(name As String) As CadLayer
-        Dim found = List.Find(Function(l) String.Equals(l.Name, name, StringComparison.OrdinalIgnoreCase))
+        Dim found = Named(name)
         If found IsNot Nothing Then Return found
         found = New CadLayer With {.Doc = Doc, .Name = name}
         List.Add(found)
         Return found
+    End Function
+
+    Private Function Named(name As String) As CadLayer
+        Return List.Find(Function(l) String.Equals(l.Name, name, StringComparison.OrdinalIgnoreCase))
     End Function
 End Class
 
