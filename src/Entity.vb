@@ -269,7 +269,7 @@ Public Class Entity
     ''' </summary>
     Function Offset(Distance As Double) As Entity
         Dim ObjOut As Object = CadObj.Offset(Distance)
-        Return New Entity(ObjOut)
+        Return New Entity(ObjOut(0))
     End Function
 
     Function Mirror(Pt1 As Double(), Pt2 As Double()) As Entity
@@ -362,7 +362,7 @@ Public Class Entity
         Dim cmd_test As String = "(Setvar ""USERR1"" (Cdr (Assoc 42 A)))"
         Document.SendCommand(cmd)
         Document.SendCommand(cmd_test)
-        Dim outrot As Long = Document.GetVariable("USERR1")
+        Dim outrot As Double = Document.GetVariable("USERR1")
         Return outrot
     End Function
 
@@ -418,12 +418,12 @@ Public Class Entity
             For i = 0 To data.Length - 1 Step 2
                 ' Real and integer codes are written unquoted so they are stored as numbers.
                 If data(i) = 1040 Or data(i) = 1041 Or data(i) = 1042 Or data(i) = 1070 Or data(i) = 1071 Then
-                    subout &= vbCr & String.Format(subtemplate, CLng(data(i)), data(i + 1))
+                    subout &= vbCr & String.Format(Globalization.CultureInfo.InvariantCulture, subtemplate, CLng(data(i)), data(i + 1))
                 ElseIf data(i) = 1010 Or data(i) = 1011 Or data(i) = 1012 Or data(i) = 1013 Then
                     ' Point codes expect a Double array with at least three elements, written as a
                     ' quoted list.
                     Dim trip() As Double = data(i + 1)
-                    Dim triplist As String = "'(" & trip(0) & " " & trip(1) & " " & trip(2) & ")"
+                    Dim triplist As String = String.Format(Globalization.CultureInfo.InvariantCulture, "'({0} {1} {2})", trip(0), trip(1), trip(2))
                     subout &= vbCr & String.Format(subtemplate, CLng(data(i)), triplist)
                 Else
                     ' Any other code is written as a quoted string.

@@ -15,7 +15,9 @@ Public Class Form1
                 s(i).SetXData("MM", 1000, "ABC", 1070, 12, 1070, 12)
             Next
 
-            Dim oEntity As Entity = s(0)
+            If s.Count > 0 Then
+                Dim oEntity As Entity = s(0)
+            End If
 
         End If
 

@@ -55,11 +55,11 @@ Public Class SelectionSet
     End Sub
     Public Sub Select3()
         '全部物体
-        CadObj.Select(4)
+        CadObj.Select(5)
     End Sub
     Public Sub Select3(ByVal FilterType As Short(), ByVal FilterData As Object())
         '全部物体，过滤物体
-        CadObj.Select(4, , , FilterType, FilterData)
+        CadObj.Select(5, , , FilterType, FilterData)
     End Sub
     Public Sub SelectAtPoint(ByVal pt As Double(), ByVal FilterType As Short(), ByVal FilterData As Object())
         '选择点

@@ -335,13 +335,14 @@ Public Class CadEntity
     End Function
 
     ''' <summary>
-    ''' A new object: a line moved to its left by distance, an arc with its radius grown by it.
+    ''' An array of the one new object: a line moved to its left by distance, an arc with its radius
+    ''' grown by it.
     ''' </summary>
-    Public Function Offset(distance As Double) As CadEntity
+    Public Function Offset(distance As Double) As Object()
         If Type <> "LINE" AndAlso Type <> "ARC" Then Throw New NotSupportedException("Offset of " & Type)
         Dim moved = Copy()
         If Type = "ARC" Then moved.Item(40) = Item(40) + distance Else moved.Move({0, 0}, {-distance * Sin(Angle), distance * Cos(Angle)})
-        Return moved
+        Return {moved}
     End Function
 
     ''' <summary>

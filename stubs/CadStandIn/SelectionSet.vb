@@ -53,12 +53,12 @@ Public Class CadSelectionSet
 
     ''' <summary>
     ''' Mode 0 takes the objects inside or crossing the rectangle p1-p2, 1 those wholly inside it,
-    ''' 4 every object.
+    ''' 5 every object.
     ''' </summary>
     Public Sub [Select](mode As Integer, Optional p1 As Double() = Nothing, Optional p2 As Double() = Nothing,
                         Optional types As Short() = Nothing, Optional values As Object() = Nothing)
         For Each entity In Doc.Entities
-            If mode = 4 Then
+            If mode = 5 Then
                 Take(entity, types, values)
             Else
                 Dim box = entity.Box, low = {Math.Min(p1(0), p2(0)), Math.Min(p1(1), p2(1))}, high = {Math.Max(p1(0), p2(0)), Math.Max(p1(1), p2(1))}
