@@ -411,7 +411,7 @@ Public Class CadEntity
     ''' <summary>
     ''' The angle of a-b from the X axis, 0 to 2 pi.
     ''' </summary>
-    Private Shared Function Direction(a As Double(), b As Double()) As Double
+    Friend Shared Function Direction(a As Double(), b As Double()) As Double
         Return Sweep(0, Atan2(b(1) - a(1), b(0) - a(0))) Mod (2 * PI)
     End Function
 

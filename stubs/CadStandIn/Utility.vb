@@ -46,7 +46,6 @@ Public Class CadUtility
     ''' The angle of the line p1-p2 from the X axis, in radians from 0 to 2 pi.
     ''' </summary>
     Public Function AngleFromXAxis(p1 As Double(), p2 As Double()) As Double
-        Dim a = Math.Atan2(p2(1) - p1(1), p2(0) - p1(0))
-        Return If(a < 0, a + 2 * Math.PI, a)
+        Return CadEntity.Direction(p1, p2)
     End Function
 End Class
