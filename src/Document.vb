@@ -26,7 +26,7 @@ Public Class Document
     Public Shared Sub SendCommand(ByVal value As String)
         ' The trailing carriage return acts as Enter, so the command runs instead of waiting on
         ' the command line.
-        CadObj.SendCommand(Value & vbCr)
+        CadObj.SendCommand(value & vbCr)
     End Sub
 
     Public Shared Function HandleToObject(ByVal value As String) As Entity
@@ -61,18 +61,15 @@ Add:
 #Region "Desenho"
 
     Public Shared Function AddLine(ByVal Spt() As Double, ByVal Ept() As Double) As Entity
-        Dim o = CadObj.ModelSpace.AddLine(Spt, Ept)
-        Return New Entity(o)
+        Return New Entity(CadObj.ModelSpace.AddLine(Spt, Ept))
     End Function
 
     Public Shared Function AddText(ByVal Text As String, ByVal pt() As Double, ByVal H As Double) As Entity
-        Dim o = CadObj.ModelSpace.AddText(Text, pt, H)
-        Return New Entity(o)
+        Return New Entity(CadObj.ModelSpace.AddText(Text, pt, H))
     End Function
 
     Public Shared Function AddLightWeightPolyline(ByVal pts() As Double) As Entity
-        Dim o = CadObj.ModelSpace.AddLightWeightPolyline(pts)
-        Return New Entity(o)
+        Return New Entity(CadObj.ModelSpace.AddLightWeightPolyline(pts))
     End Function
 
     Public Shared Function AddLightWeightPolyline(ByVal pts As List(Of Double())) As Entity
@@ -83,24 +80,19 @@ Add:
             p.Add(pts(i)(0))
             p.Add(pts(i)(1))
         Next
-        Dim pp() As Double = p.ToArray
-        Dim o = CadObj.ModelSpace.AddLightWeightPolyline(pp)
-        Return New Entity(o)
+        Return New Entity(CadObj.ModelSpace.AddLightWeightPolyline(p.ToArray))
     End Function
 
     Public Shared Function AddArc(ByVal Center() As Double, ByVal Radius As Double, ByVal StartAngle As Double, ByVal EndAngle As Double) As Entity
-        Dim o = CadObj.ModelSpace.AddArc(Center, Radius, StartAngle, EndAngle)
-        Return New Entity(o)
+        Return New Entity(CadObj.ModelSpace.AddArc(Center, Radius, StartAngle, EndAngle))
     End Function
 
     Public Shared Function AddDimAligned(ByVal ExtLine1Point() As Double, ByVal ExtLine2Point() As Double, ByVal TextPosition() As Double) As Entity
-        Dim o = CadObj.ModelSpace.AddDimAligned(ExtLine1Point, ExtLine2Point, TextPosition)
-        Return New Entity(o)
+        Return New Entity(CadObj.ModelSpace.AddDimAligned(ExtLine1Point, ExtLine2Point, TextPosition))
     End Function
 
     Public Shared Function InsertBlock(ByVal InsertionPoint() As Double, ByVal Name As String, ByVal Xscale As Double, ByVal Yscale As Double, ByVal ZScale As Double, ByVal Rotation As Double) As Entity
-        Dim o = CadObj.ModelSpace.InsertBlock(InsertionPoint, Name, Xscale, Yscale, ZScale, Rotation)
-        Return New Entity(o)
+        Return New Entity(CadObj.ModelSpace.InsertBlock(InsertionPoint, Name, Xscale, Yscale, ZScale, Rotation))
     End Function
 
 #End Region

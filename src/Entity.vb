@@ -163,8 +163,7 @@ Public Class Entity
 
     Public ReadOnly Property Coordinates As Double()
         Get
-            Dim outarr As Double() = CadObj.Coordinates
-            Return outarr
+            Return CadObj.Coordinates
         End Get
     End Property
     Public Property Coordinate(i As Integer) As Double()
@@ -230,16 +229,12 @@ Public Class Entity
     ''' </summary>
     Public ReadOnly Property TrueColor As Long()
         Get
-            Dim r As Long = CadObj.TrueColor.Red
-            Dim g As Long = CadObj.TrueColor.Green
-            Dim b As Long = CadObj.TrueColor.Blue
-            Return {r, g, b}
+            Return {CadObj.TrueColor.Red, CadObj.TrueColor.Green, CadObj.TrueColor.Blue}
         End Get
     End Property
 
     Function Copy() As Entity
-        Dim EntObj As Object = CadObj.Copy
-        Return New Entity(EntObj)
+        Return New Entity(CadObj.Copy)
     End Function
 
     Sub Delete()
@@ -253,11 +248,7 @@ Public Class Entity
         Dim PointMin As Object = Nothing
         Dim PointMax As Object = Nothing
         CadObj.GetBoundingBox(PointMin, PointMax)
-        Dim mH As Double = PointMin(0)
-        Dim mV As Double = PointMin(1)
-        Dim xH As Double = PointMax(0)
-        Dim xV As Double = PointMax(1)
-        Return {mH, mV, xH, xV}
+        Return {PointMin(0), PointMin(1), PointMax(0), PointMax(1)}
     End Function
 
     Sub Move(Pt1 As Double(), Pt2 As Double())
@@ -273,8 +264,7 @@ Public Class Entity
     End Function
 
     Function Mirror(Pt1 As Double(), Pt2 As Double()) As Entity
-        Dim ObjOut As Object = CadObj.Mirror(Pt1, Pt2)
-        Return New Entity(ObjOut)
+        Return New Entity(CadObj.Mirror(Pt1, Pt2))
     End Function
 
     Sub Rotate(Pt As Double(), RotationAngle As Double)
@@ -362,8 +352,7 @@ Public Class Entity
         Dim cmd_test As String = "(Setvar ""USERR1"" (Cdr (Assoc 42 A)))"
         Document.SendCommand(cmd)
         Document.SendCommand(cmd_test)
-        Dim outrot As Double = Document.GetVariable("USERR1")
-        Return outrot
+        Return Document.GetVariable("USERR1")
     End Function
 
     Public Property LinearScaleFactor As Double
@@ -452,10 +441,7 @@ Public Class Entity
                     ' A point value that does not split into exactly three parts is dropped
                     ' without adding an entry.
                     If subarr.Length = 3 Then
-                        Dim dX As Double = Val(subarr(0))
-                        Dim dY As Double = Val(subarr(1))
-                        Dim dZ As Double = Val(subarr(2))
-                        outdata.Add({dX, dY, dZ})
+                        outdata.Add({Val(subarr(0)), Val(subarr(1)), Val(subarr(2))})
                     End If
                 End Sub
         Dim L As Integer = txt.Length
@@ -478,8 +464,7 @@ Public Class Entity
                 If SplitCode = "1010" Or SplitCode = "1011" Or SplitCode = "1012" Or SplitCode = "1013" Then
                     ptArr(SplitVal)
                 ElseIf SplitCode = "1040" Or SplitCode = "1041" Or SplitCode = "1042" Then
-                    Dim d As Double = Val(SplitVal)
-                    outdata.Add(d)
+                    outdata.Add(Val(SplitVal))
                 ElseIf SplitCode = "1070" Then
                     Dim s As Short = Val(SplitVal)
                     outdata.Add(s)

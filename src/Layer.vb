@@ -82,10 +82,7 @@ Public Class Layer
     Public ReadOnly Property TrueColor As Long()
         Get
             '获取图层真彩色
-            Dim Red As Long = CadObj.TrueColor.Red
-            Dim Green As Long = CadObj.TrueColor.Green
-            Dim Blue As Long = CadObj.TrueColor.Blue
-            Return {Red, Green, Blue}
+            Return {CadObj.TrueColor.Red, CadObj.TrueColor.Green, CadObj.TrueColor.Blue}
         End Get
     End Property
     ''' <summary>
