@@ -349,9 +349,9 @@ Public Class Entity
         ' Loads the entity's data list into A, then copies its group 42 value into USERR1 so it
         ' can be read back through GetVariable.
         Dim cmd As String = "(Setq A (Entget (Handent """ & CadObj.Handle & """)))"
-        Dim cmd_test As String = "(Setvar ""USERR1"" (Cdr (Assoc 42 A)))"
+        Dim setvarCmd As String = "(Setvar ""USERR1"" (Cdr (Assoc 42 A)))"
         Document.SendCommand(cmd)
-        Document.SendCommand(cmd_test)
+        Document.SendCommand(setvarCmd)
         Return Document.GetVariable("USERR1")
     End Function
 
@@ -402,7 +402,7 @@ Public Class Entity
         Dim template As String = "(Setq xdata  (List (Append (List -3) (List(Append (List """ & Name & """) (List {0}))))))"
         Dim subtemplate As String = "(Cons {0} {1})"
         ' When data is empty, nothing is sent, including Regapp.
-        If data.Length - 1 > -1 Then
+        If data.Length > 0 Then
             Dim subout As String = ""
             For i = 0 To data.Length - 1 Step 2
                 ' Real and integer codes are written unquoted so they are stored as numbers.
@@ -411,9 +411,9 @@ Public Class Entity
                 ElseIf data(i) = 1010 Or data(i) = 1011 Or data(i) = 1012 Or data(i) = 1013 Then
                     ' Point codes expect a Double array with at least three elements, written as a
                     ' quoted list.
-                    Dim trip() As Double = data(i + 1)
-                    Dim triplist As String = String.Format(Globalization.CultureInfo.InvariantCulture, "'({0} {1} {2})", trip(0), trip(1), trip(2))
-                    subout &= vbCr & String.Format(subtemplate, CLng(data(i)), triplist)
+                    Dim point() As Double = data(i + 1)
+                    Dim pointList As String = String.Format(Globalization.CultureInfo.InvariantCulture, "'({0} {1} {2})", point(0), point(1), point(2))
+                    subout &= vbCr & String.Format(subtemplate, CLng(data(i)), pointList)
                 Else
                     ' Any other code is written as a quoted string.
                     subout &= vbCr & String.Format(subtemplate, CLng(data(i)), " """ & data(i + 1) & """ ")
@@ -435,7 +435,7 @@ Public Class Entity
     ''' </summary>
     Private Function GetData(txt As String) As List(Of Object)
         Dim outdata As New List(Of Object)
-        Dim ptArr As Action(Of String) =
+        Dim addPoint As Action(Of String) =
                 Sub(str)
                     Dim subarr() As String = Split(str, " ")
                     ' A point value that does not split into exactly three parts is dropped
@@ -452,17 +452,17 @@ Public Class Entity
         txt = Mid(txt, 1, L - 2)
         txt = Mid(txt, 3)
         txt = txt.Replace(") (", vbCr)
-        Dim tab() As String = Split(txt, vbCr)
+        Dim pairs() As String = Split(txt, vbCr)
         ' The ". " part is optional because point pairs print as a plain list, "1010 1.0 2.0 3.0",
         ' with no dot.
         Dim regStr As String = "(?<A>\d{4})\s([.]\s)?(?<B>.+)"
-        For i = 0 To tab.Length - 1
-            If Regex.IsMatch(tab(i), regStr) Then
-                Dim Strmatch As Match = Regex.Match(tab(i), regStr)
+        For i = 0 To pairs.Length - 1
+            If Regex.IsMatch(pairs(i), regStr) Then
+                Dim Strmatch As Match = Regex.Match(pairs(i), regStr)
                 Dim SplitCode As String = Strmatch.Groups("A").Value
                 Dim SplitVal As String = Strmatch.Groups("B").Value
                 If SplitCode = "1010" Or SplitCode = "1011" Or SplitCode = "1012" Or SplitCode = "1013" Then
-                    ptArr(SplitVal)
+                    addPoint(SplitVal)
                 ElseIf SplitCode = "1040" Or SplitCode = "1041" Or SplitCode = "1042" Then
                     outdata.Add(Val(SplitVal))
                 ElseIf SplitCode = "1070" Then

@@ -172,28 +172,28 @@ Public Class Utility
     End Function
 
     Public Shared Function GetEntity(Optional ByVal Prompt As String = "选择对象") As Entity
-        Dim h As Object = Nothing
+        Dim picked As Object = Nothing
         ' The Lisp clears USERS1, then stores the picked entity's handle (DXF group 5) in it.
         Dim cmd = "(Setvar ""USERS1"" """")(Setq A (Entget (Car (entsel """ & Prompt & """))))(Setvar ""USERS1"" (Cdr (Assoc 5 A)))"
         Document.SendCommand(cmd)
-        Dim i As String
+        Dim handle As String
         Dim Flag As Boolean = True
         ' Reads that throw are ignored and retried. The loop exits after the first read that
         ' succeeds, whatever its value.
         While Flag
             Try
-                i = Document.GetVariable("USERS1")
+                handle = Document.GetVariable("USERS1")
                 Flag = False
                 ' An empty handle means nothing was picked, so Nothing is returned.
-                If Not i = "" Then
-                    h = Document.HandleToObject(i)
+                If Not handle = "" Then
+                    picked = Document.HandleToObject(handle)
                 End If
             Catch
 
             End Try
         End While
-        If Not h Is Nothing Then
-            Return h
+        If Not picked Is Nothing Then
+            Return picked
         Else
             Return Nothing
         End If
